@@ -45,6 +45,11 @@ Friend Module FormDriver
                End Sub
     End Function
 
+    ''' <summary>The text of a message box, which Mono's message box keeps in a private field.</summary>
+    Function MessageOf(box As Form) As String
+        Return CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box))
+    End Function
+
     ''' <summary>Makes a new empty folder under parent and returns its path.</summary>
     Function NewFolder(parent As String) As String
         Return Directory.CreateDirectory(Path.Combine(parent, "swimdb-" & Guid.NewGuid().ToString("N"))).FullName

@@ -25,11 +25,18 @@ Public Class frmMainTests
         Return String.Join(",", Enumerable.Range(1, fieldCount).Select(Function(i) prefix & i))
     End Function
 
-    Private Sub Convert(sourceText As String, outputText As String, ParamArray captions As String())
+    ''' <summary>Converts, checks the captions of the message boxes shown and returns their texts.</summary>
+    Private Function Convert(sourceText As String, outputText As String, ParamArray captions As String()) As List(Of String)
         form.Controls("txt61Path").Text = sourceText
         form.Controls("txt60Path").Text = outputText
-        Assert.Equal(captions, Click(form, "Btn61to60"))
-    End Sub
+        Dim messages As New List(Of String)
+        Assert.Equal(captions, Click(form, "Btn61to60",
+                                     Sub(box)
+                                         messages.Add(MessageOf(box))
+                                         box.Close()
+                                     End Sub))
+        Return messages
+    End Function
 
     ''' <summary>The output table keeps the header and the record, each cut to the first fieldCount fields.</summary>
     Private Sub AssertCut(name As String, fieldCount As Integer)
@@ -79,11 +86,11 @@ Public Class frmMainTests
     End Sub
 
     <Theory>
-    <InlineData("txt61Path")>
-    <InlineData("txt60Path")>
-    Public Sub ConvertWithAnEmptyFieldShowsTheErrorAndWritesNothing(emptyField As String)
+    <InlineData("txt61Path", "Ver.6.1データフォルダを指定してください。")>
+    <InlineData("txt60Path", "変換後データ出力先フォルダを指定してください。")>
+    Public Sub ConvertWithAnEmptyFieldShowsTheErrorAndWritesNothing(emptyField As String, message As String)
         WriteTable(Path.Combine(source, "記録.txt"), 52)
-        Convert(If(emptyField = "txt61Path", " ", source), If(emptyField = "txt60Path", " ", output), "エラー")
+        Assert.Equal({message}, Convert(If(emptyField = "txt61Path", " ", source), If(emptyField = "txt60Path", " ", output), "エラー"))
         Assert.Empty(Directory.GetFileSystemEntries(output))
     End Sub
 
@@ -101,7 +108,7 @@ Public Class frmMainTests
 
     <Fact>
     Public Sub ConvertFromAMissingFolderShowsTheError()
-        Convert(Path.Combine(source, "missing"), output, "エラー")
+        Assert.Contains("missing", Convert(Path.Combine(source, "missing"), output, "エラー").Single())
     End Sub
 
     <Fact>
