@@ -2,16 +2,10 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Drives frmMain as a user does: shows it, reaches its controls by name and clicks its buttons,
+''' Drives a shown frmMain as a user does: reaches its controls by name and clicks its buttons,
 ''' answering each modal window that the click opens.
 ''' </summary>
 Friend Module FormDriver
-
-    Function ShowMain() As frmMain
-        Dim form As New frmMain
-        form.Show()
-        Return form
-    End Function
 
     ''' <summary>
     ''' Clicks the named button of form. Each modal window that opens is handed to answer, or closed

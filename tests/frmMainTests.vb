@@ -6,9 +6,13 @@ Public Class frmMainTests
 
     Private Shared ReadOnly ShiftJis As Encoding = Encoding.GetEncoding("Shift-JIS")
 
-    Private ReadOnly form As frmMain = ShowMain()
+    Private ReadOnly form As New frmMain
     Private ReadOnly source As String = NewFolder(Path.GetTempPath())
     Private ReadOnly output As String = NewFolder(Path.GetTempPath())
+
+    Public Sub New()
+        form.Show()
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         form.Dispose()

@@ -1,23 +1,11 @@
 '------------------------------------------------------------------------------
 ' The Visual Basic application framework's settings for this program: it opens
-' frmMain and ends when frmMain closes.
+' frmMain and, by the framework's default, ends when frmMain closes.
 '------------------------------------------------------------------------------
-
-Option Strict On
-Option Explicit On
 
 Namespace My
 
     Partial Friend Class MyApplication
-
-        <Global.System.Diagnostics.DebuggerStepThroughAttribute()>
-        Public Sub New()
-            MyBase.New(Global.Microsoft.VisualBasic.ApplicationServices.AuthenticationMode.Windows)
-            Me.IsSingleInstance = False
-            Me.EnableVisualStyles = True
-            Me.SaveMySettingsOnExit = True
-            Me.ShutdownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses
-        End Sub
 
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()>
         Protected Overrides Sub OnCreateMainForm()
