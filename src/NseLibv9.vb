@@ -423,14 +423,17 @@ Public Module NseLibv9
                     ch = ch + 1
                     If ch = Pos Then
                         IsChr = 0
+                        Exit For
                     End If
                 Case Else       '全角判定（2Byteであることが条件）
                     ch = ch + 2
                     If ch = Pos Then
                         IsChr = 1
+                        Exit For
                     End If
                     If ch > Pos Then
                         IsChr = -1
+                        Exit For
                     End If
             End Select
         Next i
@@ -521,7 +524,7 @@ Public Module NseLibv9
     ''' </summary>
     Public Function GetIntervalTime(ByVal stime As Double, ByVal etime As Double) As Double
 
-        Dim tmp As Single
+        Dim tmp As Double
         If etime >= stime Then
             tmp = etime
         Else
@@ -868,7 +871,7 @@ Public Module NseLibv9
                 ToLng = CLng(strNum)
             Else
                 buffer = Mid$(strNum, 1, sch - 1)
-                If Trim(buffer) <> "" Then
+                If IsNumeric(buffer) Then
                     ToLng = CLng(buffer)
                 Else
                     ToLng = CLng(0)
@@ -1218,7 +1221,7 @@ Public Module NseLibv9
         RegList = Org.GetValueNames()
 
         For Each ValName In RegList
-            Des.SetValue(ValName, Org.GetValue(ValName))
+            Des.SetValue(ValName, Org.GetValue(ValName, Nothing, Microsoft.Win32.RegistryValueOptions.DoNotExpandEnvironmentNames), Org.GetValueKind(ValName))
         Next
 
 
@@ -1246,18 +1249,18 @@ Public Module NseLibv9
             'Recursion.サブキーのコピー
             CopyRegist = CopyRegist(AddKey, RootKey)
 
+            RootKey.Close()
+            AddKey.Close()
+
             If CopyRegist = False Then
                 Exit For
             End If
-
-            RootKey.Close()
-            AddKey.Close()
 
         Next
 
         If CopyRegist = False Then
             '失敗したらサブキーごと消そう
-            Des.DeleteSubKeyTree(Des.Name)
+            Des.DeleteSubKeyTree("")
         End If
 
     End Function

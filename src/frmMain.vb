@@ -136,7 +136,7 @@ Public Class frmMain
 
         Try
             '変換元DBファイルオープン
-            fsr = New IO.FileStream(sFromFile, IO.FileMode.Open)
+            fsr = New IO.FileStream(sFromFile, IO.FileMode.Open, IO.FileAccess.Read)
             srRecord = New StreamReader(fsr, Encoding.GetEncoding("Shift-JIS"))
 
             'ヘッダー行読込み
@@ -186,8 +186,8 @@ Public Class frmMain
             If WriteNum <> 0 Then
                 FileClose(WriteNum)
             End If
-            srRecord.Close()
-            fsr.Close()
+            If srRecord IsNot Nothing Then srRecord.Close()
+            If fsr IsNot Nothing Then fsr.Close()
         End Try
 
     End Sub
@@ -208,7 +208,7 @@ Public Class frmMain
         ' keeps its first 49 fields, joined by commas again.
         For i = 1 To iItemCnt
             sData = NseLibv9.GetArgv(sRecord, i, ",")
-            If sNewRecord = "" Then
+            If i = 1 Then
                 sNewRecord = sData
             Else
                 sNewRecord = sNewRecord & "," & sData

@@ -974,7 +974,7 @@ Lb_RtnErr:
 
     ''' <summary>
     ''' Returns "" for a missing file without setting sErr. When the FileVersion text is empty,
-    ''' builds the number from the numeric parts in the order Major.Minor.Private.Build.
+    ''' builds the number from the numeric parts in the order Major.Minor.Build.Private.
     ''' </summary>
     Public Function GetFileVer(sFile As String,
                                Optional ByRef sErr As String = "") As String
@@ -1004,9 +1004,9 @@ Lb_RtnErr:
             sRtn = sRtn & "."
             sRtn = sRtn & v.FileMinorPart
             sRtn = sRtn & "."
-            sRtn = sRtn & v.FilePrivatePart
-            sRtn = sRtn & "."
             sRtn = sRtn & v.FileBuildPart
+            sRtn = sRtn & "."
+            sRtn = sRtn & v.FilePrivatePart
 
         Catch ex As Exception
             sErr = ex.Message
@@ -1349,7 +1349,7 @@ Lb_RtnErr:
         iLen = Len(sText)
         ilenB = LenB(sText)
 
-        If (ilenB * 2) = iLen Then
+        If ilenB = (iLen * 2) Then
             shCharFlg = 2
 
             b = True
@@ -1402,7 +1402,7 @@ Lb_RtnErr:
             b = True
 
         Else
-            If (ilenB * 2) = iLen Then
+            If ilenB = (iLen * 2) Then
                 shCharFlg = 2
 
                 b = False
@@ -2955,6 +2955,9 @@ Lb_RtnErr_3:
                 reg.Close()
 
             End If
+            If cuKey IsNot Nothing Then
+                cuKey.Close()
+            End If
 
         End Try
 
@@ -2992,6 +2995,9 @@ Lb_RtnErr_3:
                 reg.Close()
 
             End If
+            If cuKey IsNot Nothing Then
+                cuKey.Close()
+            End If
 
         End Try
 
@@ -3006,7 +3012,7 @@ Lb_RtnErr_3:
 
         ''Valueをコピー
         For Each valName As String In Org.GetValueNames()
-            Des.SetValue(valName, Org.GetValue(valName))
+            Des.SetValue(valName, Org.GetValue(valName, Nothing, Microsoft.Win32.RegistryValueOptions.DoNotExpandEnvironmentNames), Org.GetValueKind(valName))
         Next
         ''再帰的にコピー
         For Each keyName As String In Org.GetSubKeyNames()
@@ -3022,16 +3028,16 @@ Lb_RtnErr_3:
             End If
 
             bOK = modCalveTiaV10.CopyRegist(desKey, orgKey)
+            orgKey.Close()
+            desKey.Close()
+
             If Not bOK Then
                 Exit For
             End If
-
-            orgKey.Close()
-            desKey.Close()
         Next
         ''失敗したらコピー先を削除する
         If Not bOK Then
-            Des.DeleteSubKeyTree(Des.Name)
+            Des.DeleteSubKeyTree("")
         End If
         'すべて正常にコピーできた
         Return bOK

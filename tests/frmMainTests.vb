@@ -20,9 +20,9 @@ Public Class frmMainTests
         Directory.Delete(output, True)
     End Sub
 
-    ''' <summary>Writes a Shift-JIS table of fieldCount fields: a header of names and one record.</summary>
+    ''' <summary>Writes a Shift-JIS table of fieldCount fields: a header of names, a record and a record whose first field is empty.</summary>
     Private Shared Sub WriteTable(file As String, fieldCount As Integer)
-        IO.File.WriteAllLines(file, {Table("項目", fieldCount), Table("r", fieldCount)}, ShiftJis)
+        IO.File.WriteAllLines(file, {Table("項目", fieldCount), Table("r", fieldCount), "," & Table("r", fieldCount).Substring(3)}, ShiftJis)
     End Sub
 
     Private Shared Function Table(prefix As String, fieldCount As Integer) As String
@@ -42,12 +42,13 @@ Public Class frmMainTests
         Return messages
     End Function
 
-    ''' <summary>The output table keeps the header and the record, each cut to the first fieldCount fields.</summary>
+    ''' <summary>The output table keeps the header and the records, each cut to the first fieldCount fields.</summary>
     Private Sub AssertCut(name As String, fieldCount As Integer)
         Dim lines = File.ReadAllLines(Path.Combine(output, name))
-        Assert.Equal(2, lines.Length)
+        Assert.Equal(3, lines.Length)
         Assert.Equal(fieldCount, lines(0).Split(","c).Length)
         Assert.Equal(Table("r", fieldCount), lines(1))
+        Assert.Equal("," & Table("r", fieldCount).Substring(3), lines(2))
     End Sub
 
     <Fact>
@@ -107,6 +108,23 @@ Public Class frmMainTests
         Convert(source, output, "ファイル形式エラー", "データ変換")
 
         Assert.Equal("old", File.ReadAllText(Path.Combine(output, "記録.txt")))
+        AssertCut("大会設定.txt", 79)
+    End Sub
+
+    <Fact>
+    Public Sub ConvertReadsASourceFileOpenElsewhereAndGoesOnPastALockedOne()
+        Dim records = Path.Combine(source, "記録.txt")
+        WriteTable(records, 52)
+        WriteTable(Path.Combine(source, "大会設定.txt"), 82)
+        Using reader = File.Open(records, FileMode.Open, FileAccess.Read, FileShare.Read)
+            Convert(source, output, "データ変換")
+        End Using
+        AssertCut("記録.txt", 49)
+
+        File.Delete(Path.Combine(output, "大会設定.txt"))
+        Using locked = File.Open(records, FileMode.Open, FileAccess.Read, FileShare.None)
+            Convert(source, output, "ファイル変換エラー", "データ変換")
+        End Using
         AssertCut("大会設定.txt", 79)
     End Sub
 
