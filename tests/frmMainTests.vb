@@ -20,10 +20,15 @@ Public Class frmMainTests
         Directory.Delete(output, True)
     End Sub
 
-    ''' <summary>Writes a Shift-JIS table of fieldCount fields: a header of names, a record and a record whose first field is empty.</summary>
+    ''' <summary>Writes a Shift-JIS table of fieldCount fields: a header of names, then the records.</summary>
     Private Shared Sub WriteTable(file As String, fieldCount As Integer)
-        IO.File.WriteAllLines(file, {Table("項目", fieldCount), Table("r", fieldCount), "," & Table("r", fieldCount).Substring(3)}, ShiftJis)
+        IO.File.WriteAllLines(file, Records(fieldCount).Prepend(Table("項目", fieldCount)), ShiftJis)
     End Sub
+
+    ''' <summary>Two records of fieldCount fields: a full one and one whose first field is empty.</summary>
+    Private Shared Function Records(fieldCount As Integer) As String()
+        Return {Table("r", fieldCount), "," & Table("r", fieldCount).Substring(3)}
+    End Function
 
     Private Shared Function Table(prefix As String, fieldCount As Integer) As String
         Return String.Join(",", Enumerable.Range(1, fieldCount).Select(Function(i) prefix & i))
@@ -45,10 +50,8 @@ Public Class frmMainTests
     ''' <summary>The output table keeps the header and the records, each cut to the first fieldCount fields.</summary>
     Private Sub AssertCut(name As String, fieldCount As Integer)
         Dim lines = File.ReadAllLines(Path.Combine(output, name))
-        Assert.Equal(3, lines.Length)
         Assert.Equal(fieldCount, lines(0).Split(","c).Length)
-        Assert.Equal(Table("r", fieldCount), lines(1))
-        Assert.Equal("," & Table("r", fieldCount).Substring(3), lines(2))
+        Assert.Equal(Records(fieldCount), lines.Skip(1))
     End Sub
 
     <Fact>
