@@ -115,12 +115,11 @@ Public Module NseLibv9
 
         Dim lpExitCode As Integer
         Dim hProcess As Integer
-        Dim tf As Boolean
 
         hProcess = OpenProcess(PROCESS_QUERY_INFORMATION, 1, IDProcess)
-        tf = GetExitCodeProcess(hProcess, lpExitCode)
+        GetExitCodeProcess(hProcess, lpExitCode)
 
-        tf = CloseHandle(hProcess)
+        CloseHandle(hProcess)
 
         If lpExitCode = STILL_ACTIVE Then
             Return True
@@ -179,7 +178,6 @@ Public Module NseLibv9
         Dim MyPID As Integer
         Dim hProcess As Integer
         Dim ProcessNo As String
-        Dim tf As Integer
 
         Try
             tmp_ap = Trim(file_name)
@@ -191,14 +189,14 @@ Public Module NseLibv9
                 If wFlag Then
                     hProcess = OpenProcess(SYNCHRONIZE, 1, MyPID)
                     If hProcess Then ' 0 means the call failed
-                        tf = WaitForSingleObject(hProcess, INFINITE)
-                        tf = CloseHandle(hProcess)
+                        WaitForSingleObject(hProcess, INFINITE)
+                        CloseHandle(hProcess)
                     End If
                 End If
             Else
                 ' hWndInsertAfter 0 is HWND_TOP, and with SWP_NOMOVE Or SWP_NOSIZE only the
                 ' z-order changes.
-                tf = SetWindowPos(procs(0).MainWindowHandle.ToInt32, 0, 0, 0, 0, 0, SWP_NOMOVE Or SWP_NOSIZE)
+                SetWindowPos(procs(0).MainWindowHandle.ToInt32, 0, 0, 0, 0, 0, SWP_NOMOVE Or SWP_NOSIZE)
                 ' In this branch the returned value is a process handle, not a process id.
                 MyPID = procs(0).Handle.ToInt32
             End If
@@ -804,10 +802,9 @@ Public Module NseLibv9
 
     Public Sub TopMostWindow(ByVal hwnd As Integer)
         'フォームを常に最前面に表示する
-        Dim ret As Integer
         ' -1 is HWND_TOPMOST, which keeps the window above all non-topmost windows until the flag
         ' is cleared.
-        ret = SetWindowPos(hwnd, _
+        SetWindowPos(hwnd, _
                         -1, _
                         0, _
                         0, _
@@ -986,7 +983,6 @@ Public Module NseLibv9
     Public Function LongToTime(ByVal ltime As Integer, ByVal flag As Short, Optional ByVal Fmt As String = "") As String
         Dim tmp As String
         Dim ch(8) As String
-        Dim ln As Integer
 
         If Fmt = "" Then
             Fmt = "@@:@@:@@.@@@"
@@ -1115,7 +1111,7 @@ Public Module NseLibv9
         Dim FreeNo As Integer
         Dim tmp As String
         Dim curKey As String, curSection As String
-        Dim curData As String, ch As Short
+        Dim ch As Short
         Dim tmp2 As String
 
         curSection = "" : curKey = "" : tmp2 = ""
@@ -1206,7 +1202,6 @@ Public Module NseLibv9
                                ByVal Org As Microsoft.Win32.RegistryKey) As Boolean
 
         Dim ValName As String
-        Dim tmp As String
 
         Dim RegList() As String
         Dim RootKey As Microsoft.Win32.RegistryKey
@@ -1314,8 +1309,6 @@ Public Module NseLibv9
         Dim Mi As String
         Dim s As String
         Dim dt As DateTime
-        Dim point As String = "."
-        Dim tmp As String
 
         WriteApplicationErrLog = True
 
@@ -1382,7 +1375,6 @@ Public Module NseLibv9
             strIpAddress = ipaddress.ToString
 
         Catch ex As Exception
-            Dim tmp As String = ex.ToString
 
         End Try
 
@@ -1417,7 +1409,6 @@ Public Module NseLibv9
 
 
         Catch ex As Exception
-            Dim tmp As String = ex.ToString
 
         End Try
 

@@ -793,7 +793,7 @@ Lb_RtnErr:
 
         Try
             ''フォルダーの作成
-            Dim di As System.IO.DirectoryInfo = System.IO.Directory.CreateDirectory(sDir)
+            System.IO.Directory.CreateDirectory(sDir)
 
         Catch ex As System.UnauthorizedAccessException
             sRtn = ex.Message
@@ -1108,7 +1108,6 @@ Lb_RtnErr:
 
         Dim aryDrives() As String
         Dim iPos As Integer
-        Dim sPath As String
 
         If sDir Is Nothing Then
             sDir = ""
@@ -1133,7 +1132,7 @@ Lb_RtnErr:
 
             iPos = sDir.IndexOf(sDrv, 0)
             If iPos >= 0 Then
-                sPath = CreateDir(sDir)
+                CreateDir(sDir)
 
             End If
 
