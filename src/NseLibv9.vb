@@ -565,9 +565,9 @@ Public Module NseLibv9
                     Return Sprintf & lpP1 & Sprintf(Mid(lpTempl, i + 1), lpP2, lpP3, lpP4, lpP5, lpP6, lpP7, lpP8, lpP9, lpP10)
                 ' "$" becomes a carriage return and "~" a tab, so neither can be output as itself.
                 Case "$"
-                    s = Chr(13)
+                    s = vbCr
                 Case "~"
-                    s = Chr(9)
+                    s = vbTab
             End Select
             Sprintf = Sprintf & s
             i = i + 1

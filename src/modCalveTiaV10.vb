@@ -1349,18 +1349,18 @@ Lb_RtnErr:
         ilenB = LenB(sText)
 
         If ilenB = (iLen * 2) Then
-            shCharFlg = 2
+            shCharFlg = CHAR_WIDE
 
             b = True
 
         Else
             If ilenB = iLen Then
-                shCharFlg = 1
+                shCharFlg = CHAR_HALF
 
                 b = False
 
             Else
-                shCharFlg = 3
+                shCharFlg = CHAR_MIX
 
                 b = False
 
@@ -1396,18 +1396,18 @@ Lb_RtnErr:
         ilenB = LenB(sText)
 
         If ilenB = iLen Then
-            shCharFlg = 1
+            shCharFlg = CHAR_HALF
 
             b = True
 
         Else
             If ilenB = (iLen * 2) Then
-                shCharFlg = 2
+                shCharFlg = CHAR_WIDE
 
                 b = False
 
             Else
-                shCharFlg = 3
+                shCharFlg = CHAR_MIX
 
                 b = False
 
@@ -1441,7 +1441,7 @@ Lb_RtnErr:
             GoTo Lb_RtnErr
         End If
 
-        shKanaFlg = CShort(1)
+        shKanaFlg = CHAR_HALF
         For i As Integer = 0 To sText.Length - 1
 
             sWrk = sText.Substring(i, 1)
@@ -1450,12 +1450,12 @@ Lb_RtnErr:
 
             rflg = IsKatakanaWide(sWrk)    'カタカナワイドマッチ
             If rflg = True Then
-                iWideFlg = CShort(2)
+                iWideFlg = CHAR_WIDE
 
             Else
                 rflg = IsKatakanaHalf(sWrk)    '全カタカナハーフマッチ
                 If rflg = True Then
-                    iHalfFlg = CShort(1)
+                    iHalfFlg = CHAR_HALF
 
                 Else
                     iHalfFlg = -1
@@ -1468,17 +1468,17 @@ Lb_RtnErr:
 
         Next
 
-        If iHalfFlg = 1 AndAlso iWideFlg = 2 Then
-            shKanaFlg = CShort(3)
+        If iHalfFlg = CHAR_HALF AndAlso iWideFlg = CHAR_WIDE Then
+            shKanaFlg = CHAR_MIX
             b = True
 
         Else
-            If iHalfFlg = 1 Then
-                shKanaFlg = CShort(1)
+            If iHalfFlg = CHAR_HALF Then
+                shKanaFlg = CHAR_HALF
                 b = True
 
-            ElseIf iWideFlg = 2 Then
-                shKanaFlg = CShort(2)
+            ElseIf iWideFlg = CHAR_WIDE Then
+                shKanaFlg = CHAR_WIDE
                 b = True
 
             Else
@@ -1506,7 +1506,7 @@ Lb_RtnErr:
             GoTo Lb_RtnErr
         End If
 
-        shKanaFlg = CShort(2)
+        shKanaFlg = CHAR_WIDE
         b = True
 
         Dim sWrk As String = ""
@@ -1549,7 +1549,7 @@ Lb_RtnErr:
             GoTo Lb_RtnErr
         End If
 
-        shKanaFlg = CShort(1)
+        shKanaFlg = CHAR_HALF
         b = True
 
         Dim sWrk As String = ""
@@ -1876,7 +1876,7 @@ Lb_RtnErr_3:
     ''' "12.7" gives 12, "12.7" with KIND_ROUND gives 13, and "-12.5" with KIND_ROUND gives -13.
     ''' Text with "." that fails to parse or is out of range gives 0, not shRetVal.
     ''' </summary>
-    Public Function ToShort(sNum As String, Optional shRetVal As Short = 0, Optional shRoundKind As Short = 1) As Short
+    Public Function ToShort(sNum As String, Optional shRetVal As Short = 0, Optional shRoundKind As Short = KIND_ROUND_DOWN) As Short
 
         Dim sRtn As Short = shRetVal
         Dim bRet As Boolean
@@ -1932,7 +1932,7 @@ Lb_RtnErr_3:
     ''' <summary>
     ''' Same rules as ToShort, for Integer: "7.9" gives 7 by default and 8 with KIND_ROUND.
     ''' </summary>
-    Public Function ToInt(sNum As String, Optional iRetVal As Integer = 0, Optional shRoundKind As Short = 1) As Integer
+    Public Function ToInt(sNum As String, Optional iRetVal As Integer = 0, Optional shRoundKind As Short = KIND_ROUND_DOWN) As Integer
 
         Dim sRtn As Integer = iRetVal
         Dim bRet As Boolean
@@ -1988,7 +1988,7 @@ Lb_RtnErr_3:
     ''' <summary>
     ''' Same rules as ToShort, for Long.
     ''' </summary>
-    Public Function ToLng(sNum As String, Optional lRetVal As Long = 0, Optional shRoundKind As Short = 1) As Long
+    Public Function ToLng(sNum As String, Optional lRetVal As Long = 0, Optional shRoundKind As Short = KIND_ROUND_DOWN) As Long
 
         Dim sRtn As Long = lRetVal
         Dim bRet As Boolean
@@ -2046,7 +2046,7 @@ Lb_RtnErr_3:
     ''' for shDigits 0 or more. Text that cannot be parsed ends as dcWrk 0, so the result is 0, not
     ''' dcRetVal. dcRetVal comes back only for Nothing or blank text, or when rounding throws.
     ''' </summary>
-    Public Function ToDec(sNum As String, Optional dcRetVal As Decimal = 0, Optional shRoundKind As Short = 0,
+    Public Function ToDec(sNum As String, Optional dcRetVal As Decimal = 0, Optional shRoundKind As Short = KIND_ROUND_EMPTY,
                           Optional shDigits As Short = -1) As Decimal
 
         Dim sRet As Decimal = dcRetVal
@@ -2113,7 +2113,7 @@ Lb_RtnErr_3:
     ''' Same rules as ToDec, for Double. On a failed parse TryParse leaves dcWrk at 0, so
     ''' unparseable text gives 0, not dbRetVal.
     ''' </summary>
-    Public Function ToDbl(sNum As String, Optional dbRetVal As Double = 0, Optional shRoundKind As Short = 0,
+    Public Function ToDbl(sNum As String, Optional dbRetVal As Double = 0, Optional shRoundKind As Short = KIND_ROUND_EMPTY,
                           Optional shDigits As Short = -1) As Double
 
         Dim sRet As Double = dbRetVal
@@ -2168,7 +2168,7 @@ Lb_RtnErr_3:
     ''' <summary>
     ''' Same rules as ToDec, for Single. Unparseable text gives 0, not sgRetVal.
     ''' </summary>
-    Public Function ToSng(sNum As String, Optional sgRetVal As Single = 0, Optional shRoundKind As Short = 0,
+    Public Function ToSng(sNum As String, Optional sgRetVal As Single = 0, Optional shRoundKind As Short = KIND_ROUND_EMPTY,
                           Optional shDigits As Short = -1) As Single
 
         Dim sRet As Single = sgRetVal
@@ -2224,7 +2224,7 @@ Lb_RtnErr_3:
     ''' Same rules as ToShort, for Byte. Negative whole-number text returns btRetVal, while negative
     ''' text with "." gives 0.
     ''' </summary>
-    Public Function ToByte(sNum As String, Optional btRetVal As Byte = 0, Optional shRoundKind As Short = 1) As Byte
+    Public Function ToByte(sNum As String, Optional btRetVal As Byte = 0, Optional shRoundKind As Short = KIND_ROUND_DOWN) As Byte
 
         Dim sRtn As Byte = btRetVal
         Dim bRet As Boolean
@@ -2283,7 +2283,7 @@ Lb_RtnErr_3:
     ''' value outside Short range fails all three conversions and returns shRetVal. Example: 12.5
     ''' with KIND_ROUND gives 13, and 40000 gives shRetVal.
     ''' </summary>
-    Public Function DecToShort(dcValue As Decimal, Optional shRetVal As Short = 0, Optional shRoundKind As Short = 1) As Short
+    Public Function DecToShort(dcValue As Decimal, Optional shRetVal As Short = 0, Optional shRoundKind As Short = KIND_ROUND_DOWN) As Short
 
         Dim iRtn As Short = 0
         If dcValue = 0 Then
@@ -2328,7 +2328,7 @@ Lb_RtnErr_3:
     ''' <summary>
     ''' Same rules as DecToShort, for Integer.
     ''' </summary>
-    Public Function DecToInt(dcValue As Decimal, Optional iRetVal As Integer = 0, Optional shRoundKind As Short = 1) As Integer
+    Public Function DecToInt(dcValue As Decimal, Optional iRetVal As Integer = 0, Optional shRoundKind As Short = KIND_ROUND_DOWN) As Integer
 
         Dim iRtn As Integer = 0
 
@@ -2372,7 +2372,7 @@ Lb_RtnErr_3:
     ''' <summary>
     ''' Same rules as DecToShort, for Long.
     ''' </summary>
-    Public Function DecToLng(dcValue As Decimal, Optional lRetVal As Long = 0, Optional shRoundKind As Short = 1) As Long
+    Public Function DecToLng(dcValue As Decimal, Optional lRetVal As Long = 0, Optional shRoundKind As Short = KIND_ROUND_DOWN) As Long
 
         Dim iRtn As Long = 0
 
@@ -2417,7 +2417,7 @@ Lb_RtnErr_3:
     ''' <summary>
     ''' Same rules as DecToShort, for Byte. A negative value after rounding returns btRetVal.
     ''' </summary>
-    Public Function DecToByte(dcValue As Decimal, Optional btRetVal As Byte = 0, Optional shRoundKind As Short = 1) As Byte
+    Public Function DecToByte(dcValue As Decimal, Optional btRetVal As Byte = 0, Optional shRoundKind As Short = KIND_ROUND_DOWN) As Byte
 
         Dim btRtn As Byte = 0
 
@@ -2465,7 +2465,7 @@ Lb_RtnErr_3:
     ''' <param name="shRetVal"></param>
     ''' <param name="shRoundKind"></param>
     ''' <returns></returns>
-    Public Function DblToShort(dbValue As Double, Optional shRetVal As Short = 0, Optional shRoundKind As Short = 1) As Short
+    Public Function DblToShort(dbValue As Double, Optional shRetVal As Short = 0, Optional shRoundKind As Short = KIND_ROUND_DOWN) As Short
 
         Dim iRtn As Short = 0
         If dbValue = 0 Then
@@ -2510,7 +2510,7 @@ Lb_RtnErr_3:
     ''' <param name="iRetVal"></param>
     ''' <param name="shRoundKind"></param>
     ''' <returns></returns>
-    Public Function DblToInt(dbValue As Double, Optional iRetVal As Integer = 0, Optional shRoundKind As Short = 1) As Integer
+    Public Function DblToInt(dbValue As Double, Optional iRetVal As Integer = 0, Optional shRoundKind As Short = KIND_ROUND_DOWN) As Integer
 
         Dim iRtn As Integer = 0
         If dbValue = 0 Then
@@ -2555,7 +2555,7 @@ Lb_RtnErr_3:
     ''' <param name="lRetVal"></param>
     ''' <param name="shRoundKind"></param>
     ''' <returns></returns>
-    Public Function DblToLng(dbValue As Double, Optional lRetVal As Long = 0, Optional shRoundKind As Short = 1) As Long
+    Public Function DblToLng(dbValue As Double, Optional lRetVal As Long = 0, Optional shRoundKind As Short = KIND_ROUND_DOWN) As Long
 
         Dim iRtn As Long = 0
         If dbValue = 0 Then
@@ -2598,7 +2598,7 @@ Lb_RtnErr_3:
     ''' <param name="shRetVal"></param>
     ''' <param name="shRoundKind"></param>
     ''' <returns></returns>
-    Public Function SngToShort(sgValue As Single, Optional shRetVal As Short = 0, Optional shRoundKind As Short = 1) As Short
+    Public Function SngToShort(sgValue As Single, Optional shRetVal As Short = 0, Optional shRoundKind As Short = KIND_ROUND_DOWN) As Short
 
         Dim iRtn As Short = 0
         If sgValue = 0 Then
@@ -2641,7 +2641,7 @@ Lb_RtnErr_3:
     ''' <param name="iRetVal"></param>
     ''' <param name="shRoundKind"></param>
     ''' <returns></returns>
-    Public Function SngToInt(sgValue As Single, Optional iRetVal As Integer = 0, Optional shRoundKind As Short = 1) As Integer
+    Public Function SngToInt(sgValue As Single, Optional iRetVal As Integer = 0, Optional shRoundKind As Short = KIND_ROUND_DOWN) As Integer
 
         Dim iRtn As Integer = 0
         If sgValue = 0 Then
@@ -2685,7 +2685,7 @@ Lb_RtnErr_3:
     ''' <param name="lRetVal"></param>
     ''' <param name="shRoundKind"></param>
     ''' <returns></returns>
-    Public Function SngToLng(sgValue As Single, Optional lRetVal As Long = 0, Optional shRoundKind As Short = 1) As Long
+    Public Function SngToLng(sgValue As Single, Optional lRetVal As Long = 0, Optional shRoundKind As Short = KIND_ROUND_DOWN) As Long
 
         Dim iRtn As Long = 0
         If sgValue = 0 Then
@@ -2877,7 +2877,7 @@ Lb_RtnErr_3:
     ''' The Single is widened to Double, rounded by the Double helpers and narrowed back with CSng,
     ''' so rounding sees the widened binary value.
     ''' </summary>
-    Private Function SingleRound(sgValue As Single, shDigits As Short, Optional shKindRound As Short = 0) As Single
+    Private Function SingleRound(sgValue As Single, shDigits As Short, Optional shKindRound As Short = KIND_ROUND_EMPTY) As Single
 
         ''四捨五入・単精度用
         Dim sgRtn As Single = 0
