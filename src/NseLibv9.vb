@@ -871,11 +871,11 @@ Public Module NseLibv9
                 If IsNumeric(buffer) Then
                     ToLng = CLng(buffer)
                 Else
-                    ToLng = CLng(0)
+                    ToLng = 0
                 End If
             End If
         Else
-            ToLng = CLng(0)
+            ToLng = 0
         End If
 
     End Function

@@ -186,7 +186,7 @@ Lb_RtnErr:
             sAppTitle = p.MainWindowTitle
 
             iCnt = 0
-            While hwnd <= 0 AndAlso iCnt < CShort(10)      '' 最大 10回分
+            While hwnd <= 0 AndAlso iCnt < 10      '' 最大 10回分
 
                 iCnt += 1
 
@@ -256,7 +256,7 @@ Lb_RtnErr:
         Try
 
             iCnt = 0
-            While hwnd <= 0 AndAlso iCnt < CShort(10)      '' 最大 10回分
+            While hwnd <= 0 AndAlso iCnt < 10      '' 最大 10回分
 
                 iCnt += 1
 
@@ -745,7 +745,7 @@ Lb_RtnErr:
 
         ' ドライブ名(ドライブ文字)の部分だけ取得する
         Dim drv As String = sFolderPath(0)
-        drv = drv.ToString.ToUpper
+        drv = drv.ToUpper
         Drives = GetDrives()
         If Drives Is Nothing OrElse Drives.Length <= 0 Then
             bRet = False
@@ -756,7 +756,7 @@ Lb_RtnErr:
 
             ''ドライブ一覧をループ
             Dim dp As String = Drives(i)
-            dp = dp.ToString.ToUpper
+            dp = dp.ToUpper
             dp = dp(0)
 
             If dp = drv Then
@@ -1517,11 +1517,11 @@ Lb_RtnErr:
             ' The ranges cover the katakana block, the katakana phonetic extension and the voiced
             ' and semi-voiced sound marks; the long-vowel mark ー lies in the first range.
             Select Case sWrk
-                Case CStr("゠") To CStr("ヿ")       '全角カタカナ、記号、その他
+                Case "゠" To "ヿ"       '全角カタカナ、記号、その他
                     ''Nothing
-                Case CStr("ㇰ") To CStr("ㇿ")       '全角カタカナ、記号、その他　（拡張2）
+                Case "ㇰ" To "ㇿ"       '全角カタカナ、記号、その他　（拡張2）
                     ''Nothing
-                Case CStr("゙") To CStr("゜")       '半角濁点、半濁点
+                Case "゙" To "゜"       '半角濁点、半濁点
                     ''Nothing
 
                 Case Else
@@ -1562,7 +1562,7 @@ Lb_RtnErr:
             ' long-vowel mark.
             Select Case sWrk
                 ''半角カタカナ、半角記号、濁点、半濁点
-                Case CStr("･") To CStr("ﾟ")
+                Case "･" To "ﾟ"
                     ''Nothing
 
                 Case Else
@@ -1598,12 +1598,12 @@ Lb_RtnErr:
             Select Case sWrk
                 ' Besides the hiragana block, the long-vowel mark ー and ゠ are accepted, so
                 ' hiragana text with a long-vowel mark still passes.
-                Case CStr("ぁ") To CStr("ゟ")
+                Case "ぁ" To "ゟ"
                     ''Nothing
 
-                Case CStr("ー")
+                Case "ー"
                     ''Nothing
-                Case CStr("゠")   'ひらがな＋カタカナその他（拡張1）
+                Case "゠"   'ひらがな＋カタカナその他（拡張1）
                     ''Nothing
                 Case Else
                     b = False
@@ -2818,11 +2818,11 @@ Lb_RtnErr_3:
         Dim dbRtn As Double = 0.0R
         If shDigits >= 0 Then
             Dim dSJouCnt As Double
-            dSJouCnt = System.Math.Pow(10, CDbl(shDigits))
+            dSJouCnt = System.Math.Pow(10, shDigits)
             If (dbValue > 0) Then
-                dbRtn = CDbl((System.Math.Ceiling((dbValue * dSJouCnt)) / dSJouCnt))
+                dbRtn = (System.Math.Ceiling((dbValue * dSJouCnt)) / dSJouCnt)
             Else
-                dbRtn = CDbl((System.Math.Floor((dbValue * dSJouCnt)) / dSJouCnt))
+                dbRtn = (System.Math.Floor((dbValue * dSJouCnt)) / dSJouCnt)
             End If
         Else
             dbRtn = dbValue
@@ -2838,11 +2838,11 @@ Lb_RtnErr_3:
 
         If shDigits >= 0 Then
             Dim dSJouCnt As Double
-            dSJouCnt = System.Math.Pow(10, CDbl(shDigits))
+            dSJouCnt = System.Math.Pow(10, shDigits)
             If (dbValue > 0) Then
-                dbRtn = CDbl((System.Math.Floor((dbValue * dSJouCnt)) / dSJouCnt))
+                dbRtn = (System.Math.Floor((dbValue * dSJouCnt)) / dSJouCnt)
             Else
-                dbRtn = CDbl((System.Math.Ceiling((dbValue * dSJouCnt)) / dSJouCnt))
+                dbRtn = (System.Math.Ceiling((dbValue * dSJouCnt)) / dSJouCnt)
             End If
         Else
             dbRtn = dbValue
