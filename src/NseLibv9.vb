@@ -161,10 +161,7 @@ Public Module NseLibv9
         Dim bstr As String
         bstr = Convert.ToString(num, 2).PadLeft(16, "0"c)
 
-        Dim ret As Integer
-        ret = Convert.ToInt32(bstr.Substring(bstr.Length - (rightstart + 1), len), 2)
-
-        Return ret
+        Return Convert.ToInt32(bstr.Substring(bstr.Length - (rightstart + 1), len), 2)
     End Function
 
     ''' <summary>
@@ -1385,8 +1382,7 @@ Public Module NseLibv9
     Public Function Getv4IPAddress() As String
 
         Dim strIpAddress As String = ""
-        Dim v6ipaddress As System.Net.IPAddress
-        Dim v4ipaddress As System.Net.IPAddress
+        Dim address As System.Net.IPAddress
         Dim iphostentry As System.Net.IPHostEntry
         Dim strHostName As String
         Try
@@ -1396,13 +1392,12 @@ Public Module NseLibv9
             iphostentry = System.Net.Dns.GetHostEntry(strHostName)
             ' Takes the first IPv4 address. The result is "" when there is none or the lookup
             ' fails.
-            For Each v6ipaddress In iphostentry.AddressList
+            For Each address In iphostentry.AddressList
                 'InterNetWorkV6はIPV6なので
                 'InterNetWorkV6を指定した場合Ipv6のアドレスを返す
                 'IPv4の場合は「InterNetwork」２が返ってくる
-                If v6ipaddress.AddressFamily = Sockets.AddressFamily.InterNetwork Then
-                    v4ipaddress = v6ipaddress
-                    strIpAddress = v4ipaddress.ToString
+                If address.AddressFamily = Sockets.AddressFamily.InterNetwork Then
+                    strIpAddress = address.ToString
                     Exit For
                 End If
             Next

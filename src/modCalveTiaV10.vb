@@ -403,8 +403,7 @@ Lb_RtnErr:
     Public Function ActiveProccess(ByVal sFilePath As String, Optional ByRef sErr As String = "") As Boolean
 
         sErr = ""
-        Dim bRet As Boolean = ProcessExists(sFilePath, sErr)
-        Return bRet
+        Return ProcessExists(sFilePath, sErr)
 
     End Function
 
@@ -655,8 +654,7 @@ Lb_RtnErr:
 
     Public Function IsFile(fname As String) As Boolean
 
-        Dim bRet As Boolean = System.IO.File.Exists(fname)
-        Return bRet
+        Return System.IO.File.Exists(fname)
 
     End Function
 
@@ -813,10 +811,7 @@ Lb_RtnErr:
 
     Public Function GetMeFullPath() As String
 
-        Dim sRtn As String = ""
-        sRtn = System.Reflection.Assembly.GetEntryAssembly().Location
-
-        Return sRtn
+        Return System.Reflection.Assembly.GetEntryAssembly().Location
     End Function
 
 
@@ -1179,10 +1174,7 @@ Lb_RtnErr:
     ''' <returns>ログオンユーザー名</returns>
     Public Function GetLogonUserName() As String
 
-        Dim sRtn As String
-        sRtn = System.Environment.UserName.ToString()
-
-        Return sRtn
+        Return System.Environment.UserName
 
     End Function
 
@@ -1192,10 +1184,7 @@ Lb_RtnErr:
     ''' <returns>コンピュータ名</returns>
     Public Function GetPCName() As String
 
-        Dim sRtn As String
-        sRtn = System.Environment.MachineName.ToString()
-
-        Return sRtn
+        Return System.Environment.MachineName
 
     End Function
 
@@ -1221,8 +1210,7 @@ Lb_RtnErr:
 
                 If ipa.AddressFamily = System.Net.Sockets.AddressFamily.InterNetwork Then
 
-                    Dim hostIp As System.Net.IPAddress = ipa
-                    sRtn = hostIp.ToString()
+                    sRtn = ipa.ToString()
 
                     Exit Try
 
@@ -1259,8 +1247,7 @@ Lb_RtnErr:
 
                 If ipa.AddressFamily = System.Net.Sockets.AddressFamily.InterNetworkV6 Then
 
-                    Dim hostIp As System.Net.IPAddress = ipa
-                    sRtn = hostIp.ToString()
+                    sRtn = ipa.ToString()
 
                     Exit Try
 
@@ -2854,22 +2841,19 @@ Lb_RtnErr_3:
 
     Public Function ToRoundSng(sgValue As Single, Optional shDigits As Short = 0) As Single
 
-        Dim sgRtn As Single = SingleRound(sgValue, shDigits, KIND_ROUND)
-        Return sgRtn
+        Return SingleRound(sgValue, shDigits, KIND_ROUND)
 
     End Function
 
     Public Function ToRoundSngUp(sgValue As Single, Optional shDigits As Short = 0) As Single
 
-        Dim sgRtn As Single = SingleRound(sgValue, shDigits, KIND_ROUND_UP)
-        Return sgRtn
+        Return SingleRound(sgValue, shDigits, KIND_ROUND_UP)
 
     End Function
 
     Public Function ToRoundSngDown(sgValue As Double, Optional shDigits As Short = 0) As Single
 
-        Dim db As Double = SingleRound(sgValue, shDigits, KIND_ROUND_DOWN)
-        Return db
+        Return SingleRound(sgValue, shDigits, KIND_ROUND_DOWN)
 
     End Function
 
