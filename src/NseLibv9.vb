@@ -93,10 +93,6 @@ Public Module NseLibv9
     ''' -1 passed as Integer is &amp;HFFFFFFFF, the INFINITE timeout of WaitForSingleObject.
     ''' </summary>
     Private Const INFINITE As Short = -1
-    ''' <summary>
-    ''' GetProfile also uses this value as its read buffer length, so profile values are cut to 1023
-    ''' characters.
-    ''' </summary>
     Private Const PROCESS_QUERY_INFORMATION As Integer = 1024
     Private Const STILL_ACTIVE As Integer = &H103
     Private Const SYNCHRONIZE As Integer = &H100000
@@ -174,13 +170,13 @@ Public Module NseLibv9
         Dim tmp_ap As String
         Dim MyPID As Integer
         Dim hProcess As Integer
-        Dim ProcessNo As String
+        Dim ProcessName As String
 
         Try
             tmp_ap = Trim(file_name)
-            ProcessNo = GetArgv(tmp_ap, 1, ".")
+            ProcessName = GetArgv(tmp_ap, 1, ".")
 
-            Dim procs() As Process = Process.GetProcessesByName(ProcessNo)
+            Dim procs() As Process = Process.GetProcessesByName(ProcessName)
             If procs.Length = 0 Then
                 MyPID = Shell(tmp_ap, Md)
                 If wFlag Then
@@ -732,7 +728,8 @@ Public Module NseLibv9
     End Function
     ''' <summary>
     ''' An empty lpProFile reads from win.ini through GetProfileString, and a missing key gives "".
-    ''' A blank section or key shows a message box and returns "".
+    ''' A blank section or key shows a message box and returns "". Values are read into a
+    ''' 1024-character buffer, so they are cut to 1023 characters.
     ''' </summary>
     Public Function GetProfile(ByVal lpProFile As String, ByVal lpSection As String, ByVal lpKeyName As String) As String
 
@@ -748,21 +745,21 @@ Public Module NseLibv9
         Dim lpReturnedString As String
         Dim llen As Integer
 
-        lpReturnedString = StrDup(PROCESS_QUERY_INFORMATION, vbNullChar)
+        lpReturnedString = StrDup(1024, vbNullChar)
 
         If lpProFile <> "" Then
             llen = GetPrivateProfileString(lpSection, _
                                            lpKeyName, _
                                            "", _
                                            lpReturnedString, _
-                                           PROCESS_QUERY_INFORMATION, _
+                                           1024, _
                                            lpProFile)
         Else
             llen = GetProfileString(lpSection, _
                                     lpKeyName, _
                                     "", _
                                     lpReturnedString, _
-                                    PROCESS_QUERY_INFORMATION)
+                                    1024)
         End If
 
         Return LeftA(lpReturnedString, llen)
@@ -901,11 +898,11 @@ Public Module NseLibv9
     ''' </summary>
     Public Function ToAsc(ByVal tmp As String, ByRef asciiBytes() As Byte) As Integer
 
-        Dim asciiEnc As Encoding
+        Dim sjisEnc As Encoding
         Dim unicodeEnc As Encoding
         Dim byteLen As Integer
 
-        asciiEnc = Encoding.GetEncoding(SHIFT_JIS_CODE_PAGE)
+        sjisEnc = Encoding.GetEncoding(SHIFT_JIS_CODE_PAGE)
         unicodeEnc = Encoding.Unicode
 
         If tmp = "" Or IsNothing(tmp) Then
@@ -917,7 +914,7 @@ Public Module NseLibv9
 
             ' 文字列をASCIIバイト配列に変換
             Dim unicodeBytes As Byte() = unicodeEnc.GetBytes(tmp)
-            asciiBytes = Encoding.Convert(unicodeEnc, asciiEnc, unicodeBytes)
+            asciiBytes = Encoding.Convert(unicodeEnc, sjisEnc, unicodeBytes)
 
             byteLen = UBound(asciiBytes, 1) + 1
 
@@ -930,12 +927,12 @@ Public Module NseLibv9
     End Function
     Public Function ToUnicode(ByVal asciiBytes() As Byte) As String
 
-        Dim asciiEnc As Encoding
+        Dim sjisEnc As Encoding
 
-        asciiEnc = Encoding.GetEncoding(SHIFT_JIS_CODE_PAGE)
+        sjisEnc = Encoding.GetEncoding(SHIFT_JIS_CODE_PAGE)
 
         Try
-            ToUnicode = asciiEnc.GetString(asciiBytes)
+            ToUnicode = sjisEnc.GetString(asciiBytes)
         Catch
             ToUnicode = ""
             Return ToUnicode
@@ -947,12 +944,12 @@ Public Module NseLibv9
     ''' </summary>
     Public Function MidByte(ByVal asciiBytes() As Byte, ByVal st As Short, ByVal Ln As Short) As String
 
-        Dim asciiEnc As Encoding
+        Dim sjisEnc As Encoding
 
-        asciiEnc = Encoding.GetEncoding(SHIFT_JIS_CODE_PAGE)
+        sjisEnc = Encoding.GetEncoding(SHIFT_JIS_CODE_PAGE)
 
         Try
-            MidByte = asciiEnc.GetString(asciiBytes, st - 1, Ln)
+            MidByte = sjisEnc.GetString(asciiBytes, st - 1, Ln)
         Catch
             MidByte = ""
             Return MidByte

@@ -88,31 +88,31 @@ Public Class frmMain
             Dim sRetPathDir As String()
 
             Dim sfromname As String
-            Dim srcdirname As String '複製する必要のあるテキストファイル
+            Dim srcfilepath As String '複製する必要のあるテキストファイル
 
             ' Only the top folder is searched, so subfolders are not copied.
             sRetPathDir = Directory.GetFiles(Trim(txt61Path.Text), PartsEXT, SearchOption.TopDirectoryOnly)
-            For Each srcdirname In sRetPathDir
+            For Each srcfilepath In sRetPathDir
 
-                sfromname = IO.Path.GetFileName(srcdirname)
+                sfromname = IO.Path.GetFileName(srcfilepath)
 
                 'ファイル名で分岐
                 Select Case sfromname
                     Case "大会設定.txt"
                         ' These counts are the field counts written to the 6.0 files. The header
                         ' must have at least this many fields.
-                        EditCopyFile(srcdirname, sPath60, 79)
+                        EditCopyFile(srcfilepath, sPath60, 79)
                     Case "記録.txt"
-                        EditCopyFile(srcdirname, sPath60, 49)
+                        EditCopyFile(srcfilepath, sPath60, 49)
                     Case Else
                         ' The "*.txt" search pattern can also match longer extensions that start
                         ' with .txt, so only names ending exactly in ".txt" are copied.
-                        If IO.Path.GetExtension(srcdirname) = ".txt" Then
-                            File.Copy(srcdirname, sPath60 & "\" & sfromname, True) 'ファイルの上書き
+                        If IO.Path.GetExtension(srcfilepath) = ".txt" Then
+                            File.Copy(srcfilepath, sPath60 & "\" & sfromname, True) 'ファイルの上書き
                         End If
                 End Select
 
-            Next srcdirname
+            Next srcfilepath
 
             Me.Cursor = Cursors.Default
             MessageBox.Show("データ変換が完了しました。", "データ変換")

@@ -51,12 +51,12 @@ Public Module modCalveTiaV10
                 GoTo Lb_RtnErr
             End If
 
-            Dim aryFolder As String = System.IO.Path.GetDirectoryName(sAppFilePath)
-            aryFolder = aryFolder.Trim()
+            Dim sFolder As String = System.IO.Path.GetDirectoryName(sAppFilePath)
+            sFolder = sFolder.Trim()
             ' A bare file name has no directory part, so it is resolved against the startup
             ' folder. If that folder is missing, SetCurrentPaths returns the name unchanged and
             ' the File.Exists check below fails.
-            If aryFolder = "" Then
+            If sFolder = "" Then
                 ''カレントディレクトリから起動する
                 Dim sFileName As String = System.IO.Path.GetFileName(sAppFilePath)
                 sAppFilePath = SetCurrentPaths(sFileName, sErr)
@@ -1195,16 +1195,16 @@ Lb_RtnErr:
     Public Function GetIPv4() As String
         ''自PCのIPアドレスを取得
         Dim sRtn As String = ""
-        Dim ipAddr As String
+        Dim hostName As String
         Dim ipEntry As System.Net.IPHostEntry
 
         Dim ipa As System.Net.IPAddress
         Try
             'ホスト名の取得()
-            ipAddr = System.Net.Dns.GetHostName()
+            hostName = System.Net.Dns.GetHostName()
 
             ''自PCのIPアドレスを取得
-            ipEntry = System.Net.Dns.GetHostEntry(ipAddr)
+            ipEntry = System.Net.Dns.GetHostEntry(hostName)
 
             For Each ipa In ipEntry.AddressList
 
@@ -1232,16 +1232,16 @@ Lb_RtnErr:
     Public Function GetIPv6() As String
         ''自PCのIPアドレスを取得
         Dim sRtn As String = ""
-        Dim ipAddr As String
+        Dim hostName As String
         Dim ipEntry As System.Net.IPHostEntry
 
         Dim ipa As System.Net.IPAddress
         Try
             'ホスト名の取得()
-            ipAddr = System.Net.Dns.GetHostName()
+            hostName = System.Net.Dns.GetHostName()
 
             ''自PCのIPアドレスを取得
-            ipEntry = System.Net.Dns.GetHostEntry(ipAddr)
+            ipEntry = System.Net.Dns.GetHostEntry(hostName)
 
             For Each ipa In ipEntry.AddressList
 
@@ -3115,8 +3115,8 @@ Lb_RtnErr_3:
         ''文字列長を取得（全角半角混在）
 
         LenA = 0
-        For _L As Integer = 1 To tmp.Length
-            Select Case IsHalfChar(tmp.Substring(_L - 1, 1))
+        For i As Integer = 1 To tmp.Length
+            Select Case IsHalfChar(tmp.Substring(i - 1, 1))
                 Case True : LenA = LenA + 1
                 Case False : LenA = LenA + 2
             End Select
